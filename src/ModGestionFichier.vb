@@ -1,0 +1,61 @@
+Module ModGestionFichier
+#Region "Structure_de_donnees"
+    Structure Structure_Nom_Fichier
+        Dim Dossier As String
+        Dim NomFile As String
+    End Structure
+#End Region
+#Region "Fonction_API"
+
+#End Region
+    ''' <summary>
+    ''' Splits at the last backslash, and the folder keeps it: "C:\A\b.txt" gives "C:\A\" and
+    ''' "b.txt". With no backslash the folder is "" and the name is the whole string. A Nothing
+    ''' input returns both empty.
+    ''' </summary>
+    Public Function TableauNom(ByVal Chaine As String) As Structure_Nom_Fichier
+        ' Traitement de la chaine 
+        ' Retourne dossier et nom de fichier
+        Dim temp As Structure_Nom_Fichier
+        Try
+            Dim ParentID As Integer
+            ' Recherche du dernier \
+            ParentID = InStrRev(Chaine, "\")
+            temp.Dossier = Chaine.Substring(0, ParentID)
+            ' Nom fichier
+            temp.NomFile = Chaine.Substring(ParentID, Chaine.Length - ParentID)
+        Catch ex As Exception
+            temp.Dossier = ""
+            temp.NomFile = ""
+        End Try
+        Return temp
+    End Function
+    Public Sub MessageLog(Texte As String)
+    End Sub
+
+    ''' <summary>
+    ''' Each lookup is guarded so that a failure puts its error text in the mail body instead of
+    ''' stopping the send.
+    ''' </summary>
+    Public Function InfoBase() As String
+
+        Dim VersionOS As String = My.Computer.Info.OSVersion
+        Dim NomComputer As String
+        Try
+            NomComputer = My.Computer.Name
+        Catch ex As Exception
+            NomComputer = "NomComputer Erreur " & ex.Message
+        End Try
+        Dim VersionCOS As String
+        Try
+            VersionCOS = My.Computer.Info.OSFullName
+        Catch ex As Exception
+            VersionCOS = "VersionOS Erreur " & ex.Message
+        End Try
+        InfoBase = "Envoi des fichiers de travail d'ExpoPC " & vbCrLf & vbCrLf &
+                        "Version GestionFichier V" & My.Application.Info.Version.ToString &
+                        vbCrLf & "VersionOS = " & VersionCOS & "/ " & VersionOS &
+                   vbCrLf & "NomComputer = " & NomComputer &
+                vbCrLf & "Dossier = " & My.Application.Info.DirectoryPath
+    End Function
+End Module
