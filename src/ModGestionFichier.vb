@@ -6,7 +6,23 @@ Module ModGestionFichier
     End Structure
 #End Region
 #Region "Fonction_API"
-
+    ''' <summary>
+    ''' Hands the file to the program the system opens it with for Verbe; on Unix through
+    ''' xdg-open. True when that program was started.
+    ''' </summary>
+    Public Function ShellDoc(ByVal Fichier As String, ByVal Verbe As String) As Boolean
+        Try
+            Dim Info As New ProcessStartInfo(Fichier) With {.Verb = Verbe, .UseShellExecute = True}
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Info = New ProcessStartInfo("xdg-open", Chr(34) + Fichier + Chr(34))
+            End If
+            Process.Start(Info)
+            Return True
+        Catch ex As Exception
+            MessageLog("Erreur ShellDoc " + Fichier + " " + ex.Message)
+            Return False
+        End Try
+    End Function
 #End Region
     ''' <summary>
     ''' Splits at the last backslash, and the folder keeps it: "C:\A\b.txt" gives "C:\A\" and
