@@ -25,8 +25,8 @@ Module ModGestionFichier
     End Function
 #End Region
     ''' <summary>
-    ''' Splits at the last backslash, and the folder keeps it: "C:\A\b.txt" gives "C:\A\" and
-    ''' "b.txt". With no backslash the folder is "" and the name is the whole string. A Nothing
+    ''' Splits at the last backslash or slash, and the folder keeps it: "C:\A\b.txt" gives "C:\A\" and
+    ''' "b.txt". With neither the folder is "" and the name is the whole string. A Nothing
     ''' input returns both empty.
     ''' </summary>
     Public Function TableauNom(ByVal Chaine As String) As Structure_Nom_Fichier
@@ -35,8 +35,8 @@ Module ModGestionFichier
         Dim temp As Structure_Nom_Fichier
         Try
             Dim ParentID As Integer
-            ' Recherche du dernier \
-            ParentID = InStrRev(Chaine, "\")
+            ' Recherche du dernier \ ou /
+            ParentID = Math.Max(InStrRev(Chaine, "\"), InStrRev(Chaine, "/"))
             temp.Dossier = Chaine.Substring(0, ParentID)
             ' Nom fichier
             temp.NomFile = Chaine.Substring(ParentID, Chaine.Length - ParentID)
