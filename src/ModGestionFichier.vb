@@ -46,7 +46,15 @@ Module ModGestionFichier
         End Try
         Return temp
     End Function
+    ''' <summary>
+    ''' Appends the time-stamped message to the program's log in the temp folder; a failure to
+    ''' write is ignored.
+    ''' </summary>
     Public Sub MessageLog(Texte As String)
+        Try
+            My.Computer.FileSystem.WriteAllText(IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, My.Application.Info.AssemblyName + ".log"), Now.ToString() + " - " + Texte + vbCrLf, True)
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>
