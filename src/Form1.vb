@@ -47,7 +47,8 @@ Public Class Form1
         Dim Lib1 As String
         Dim Lib2 As Long
         Try
-            For Each FileName In My.Computer.FileSystem.GetFiles(Dossier, SearchOption.SearchTopLevelOnly, Pat)
+            ' Names match the upper-case pattern whatever their case, as on Windows.
+            For Each FileName In My.Computer.FileSystem.GetFiles(Dossier).Where(Function(Nom) UCase(IO.Path.GetFileName(Nom)) Like Pat)
                 Lib1 = My.Computer.FileSystem.GetFileInfo(FileName).LastWriteTime
                 Lib2 = My.Computer.FileSystem.GetFileInfo(FileName).Length
                 Dim LstItem As New ListViewItem()

@@ -47,19 +47,19 @@ Public Class TestsForm
     <Fact>
     Public Sub Demarrage_ListeDossierJobEtTemp()
         Dim Dossier As String = NouveauDossier("LOG1.TXT", "MAIL2.XML", "SENDMAIL3.XML", "notes.txt")
-        File.WriteAllText(Path.Combine(Temp, "MAIL4.XML"), "t")
+        File.WriteAllText(Path.Combine(Temp, "Mail4.XML"), "t")
         File.WriteAllText(Path.Combine(Temp, "SENDMAIL5.XML"), "t")
         Registre("Bravitor\SendMailV3", "Programme", Path.Combine(Dossier, "notes.txt"))
         Registre("Bravitor\SendMailV3", "UserName", "moi@exemple.fr")
         Ouvre(Dossier)
 
         Dim Lignes = F.LstV1.Items.Cast(Of ListViewItem).ToDictionary(Function(Item) Item.Text)
-        Assert.Equal({"LOG1.TXT", "MAIL2.XML", "MAIL4.XML", "SENDMAIL3.XML", "SENDMAIL5.XML"}, Lignes.Keys.OrderBy(Function(Nom) Nom))
+        Assert.Equal({"LOG1.TXT", "MAIL2.XML", "Mail4.XML", "SENDMAIL3.XML", "SENDMAIL5.XML"}, Lignes.Keys.OrderBy(Function(Nom) Nom))
         For Each Nom In {"LOG1.TXT", "MAIL2.XML", "SENDMAIL3.XML"}
             Dim Info As New FileInfo(Path.Combine(Dossier, Nom))
             Assert.Equal({Nom, CStr(Info.LastWriteTime), CStr(Info.Length), "E"}, Lignes(Nom).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text))
         Next
-        Assert.Equal("T", Lignes("MAIL4.XML").SubItems(3).Text)
+        Assert.Equal("T", Lignes("Mail4.XML").SubItems(3).Text)
         Assert.Equal("T", Lignes("SENDMAIL5.XML").SubItems(3).Text)
         Assert.True(F.BtnSend.Enabled)
         Assert.Equal("moi@exemple.fr", F.TxtExpediteur.Text)
