@@ -12,9 +12,11 @@ Module ModGestionFichier
     ''' </summary>
     Public Function ShellDoc(ByVal Fichier As String, ByVal Verbe As String) As Boolean
         Try
-            Dim Info As New ProcessStartInfo(Fichier) With {.Verb = Verbe, .UseShellExecute = True}
+            Dim Info As ProcessStartInfo
             If Environment.OSVersion.Platform = PlatformID.Unix Then
                 Info = New ProcessStartInfo("xdg-open", Chr(34) + Fichier + Chr(34))
+            Else
+                Info = New ProcessStartInfo(Fichier) With {.Verb = Verbe, .UseShellExecute = True}
             End If
             Process.Start(Info)
             Return True
