@@ -169,8 +169,9 @@ Module ModZip
                             ' On va copier le fichier dans temp au cas où accés interdit (client Outlook)
                             DirTemp = My.Computer.FileSystem.SpecialDirectories.Temp
                             ' CopyFile does not overwrite, so an earlier copy with the same name
-                            ' is removed first.
-                            If My.Computer.FileSystem.FileExists(IO.Path.Combine(DirTemp, Nom.NomFile)) Then
+                            ' is removed first; a listed file that is itself in the temp folder is
+                            ' kept, and the copy then fails.
+                            If My.Computer.FileSystem.FileExists(IO.Path.Combine(DirTemp, Nom.NomFile)) AndAlso Not String.Equals(IO.Path.GetFullPath(X), IO.Path.GetFullPath(IO.Path.Combine(DirTemp, Nom.NomFile)), StringComparison.OrdinalIgnoreCase) Then
                                 MessageLog("Supprime copie temporaire " + IO.Path.Combine(DirTemp, Nom.NomFile))
                                 Kill(IO.Path.Combine(DirTemp, Nom.NomFile))
                             End If

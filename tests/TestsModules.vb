@@ -18,6 +18,9 @@ Public Class TestsModules
             Assert.Equal({"LOG1.TXT", "MAIL2.XML"}, Archive.Entries.Select(Function(E) E.FullName))
         End Using
         Assert.False(ModZip.ZipListeFichier("court" + vbTab + Path.Combine(Source, "absent.txt"), Zip))
+        File.WriteAllText(Path.Combine(Temp, "LOG_TEMP.TXT"), "garde")
+        Assert.False(ModZip.ZipListeFichier(Path.Combine(Temp, "LOG_TEMP.TXT"), Path.Combine(Source, "absent", "essai.zip")))
+        Assert.Equal("garde", File.ReadAllText(Path.Combine(Temp, "LOG_TEMP.TXT")))
 
         Dim Cible As String = NouveauDossier("LOG1.TXT")
         File.WriteAllText(Path.Combine(Cible, "LOG1.TXT"), "ancien")
