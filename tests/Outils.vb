@@ -31,7 +31,7 @@ Friend Module Outils
     ''' </summary>
     Sub ScriptEnregistreur(Chemin As String, Trace As String)
         File.WriteAllText(Chemin, "#!/bin/sh" + vbLf + "for a in ""$@""; do echo ""$a"" >> '" + Trace + "'; done" + vbLf)
-        Process.Start("chmod", "+x " + Chemin).WaitForExit()
+        Process.Start("chmod", "+x """ + Chemin + """").WaitForExit()
     End Sub
 
     ''' <summary>
