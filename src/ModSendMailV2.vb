@@ -169,9 +169,8 @@ Module ModSendMailV2
     End Function
 
     ''' <summary>
-    ''' Folder is PathTempPgm when longer than 3 characters, else the Tmp variable. The name comes
-    ''' only from the clock, so two sends in the same second share a name and the later save
-    ''' replaces the earlier file.
+    ''' Folder is PathTempPgm when longer than 3 characters, else the Tmp variable. The name is the
+    ''' date and time followed by the run's count of sends.
     ''' </summary>
     Private Function NomFichier() As String
         If Len(PathTempPgm) > 3 Then
@@ -180,7 +179,7 @@ Module ModSendMailV2
             NomFichier = Environ("Tmp")
         End If
         NbrMail += 1
-        NomFichier = NomFichier + "\Mail" + Format(Now(), "yyyyyHhmmss") + ".XML"
+        NomFichier = NomFichier + "\Mail" + Format(Now(), "yyyyMMddHHmmss") + "_" + CStr(NbrMail) + ".XML"
     End Function
 
     Public Function FormatBool(ByVal Value As Boolean) As String
