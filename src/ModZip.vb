@@ -102,6 +102,7 @@ Module ModZip
     Public Function UnZip(ByRef NomFichierZip As String, ByRef DirDest As String) As Boolean
         Dim NodeTempo As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
         AddNode(NomFichierZip, DirDest)
+        SaveNomZip = "" ' the next ZipFiles starts its own trace
         Dim tempo As String
 
         Try
@@ -217,7 +218,8 @@ Module ModZip
 
     ''' <summary>
     ''' AjoutDansZIP False recreates NomZip; True adds the file to it. The trace is reset only when
-    ''' NomZip differs from the previous call, so calls for one archive accumulate in one trace.
+    ''' NomZip differs from the previous call or an UnZip came between, so calls for one archive
+    ''' accumulate in one trace.
     ''' </summary>
     Public Function ZipFiles(DossierFichier As String, NomFichier As String, NomZip As String, ByVal AjoutDansZIP As Boolean) As Boolean
         Dim NodeTempo As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
