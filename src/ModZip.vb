@@ -223,7 +223,7 @@ Module ModZip
     ''' </summary>
     Public Function ZipFiles(DossierFichier As String, NomFichier As String, NomZip As String, ByVal AjoutDansZIP As Boolean) As Boolean
         Dim NodeTempo As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
-        Dim TypeTraitement As Integer
+        Dim TypeTraitement As ZipArchiveMode
         Dim tempo As String
 
         Try
@@ -233,12 +233,11 @@ Module ModZip
                 AddNode(NomZip, DossierFichier)
             End If
             If AjoutDansZIP Then
-                ' Values of ZipArchiveMode: 1 is Create, 2 is Update.
-                TypeTraitement = 2
+                TypeTraitement = ZipArchiveMode.Update
             Else
                 tempo = "Création fichier ZIP " + NomZip
                 AddXmlMsg(tempo)
-                TypeTraitement = 1
+                TypeTraitement = ZipArchiveMode.Create
                 ' Create mode fails on an existing file, hence the delete.
                 If My.Computer.FileSystem.FileExists(NomZip) Then
                     tempo = "Suppression avant extraction " + NomZip
