@@ -65,15 +65,13 @@ Module ModZip
     End Function
 
     Public Function Un_ZipKIll(ByVal FileName As String) As Boolean
-        Dim tempo As String
         Try
             Kill(FileName)
             Un_ZipKIll = True
         Catch ex As Exception
             Un_ZipKIll = False
 
-            tempo = "Erreur Suppression"
-            AddXmlMsg(tempo)
+            AddXmlMsg("Erreur Suppression")
         End Try
 
     End Function
@@ -112,17 +110,14 @@ Module ModZip
                     ' files are deleted first; entries resolving outside DirDest are never
                     ' deleted. A failed delete is only traced, and extraction then fails.
                     If CheminDansDossier(DirDest, DirDest + entry.FullName) AndAlso My.Computer.FileSystem.FileExists(DirDest + entry.FullName) Then
-                        tempo = "Suppression avant extraction " + DirDest + entry.FullName
-                        AddXmlMsg(tempo)
+                        AddXmlMsg("Suppression avant extraction " + DirDest + entry.FullName)
                         Un_ZipKIll(DirDest + entry.FullName)
                     End If
                 Next
-                tempo = "Extraction vers " + DirDest
-                AddXmlMsg(tempo)
+                AddXmlMsg("Extraction vers " + DirDest)
                 archive.ExtractToDirectory(DirDest)
                 For Each entry As ZipArchiveEntry In archive.Entries
-                    tempo = "Fichier décompressé " + DirDest + entry.FullName ' Journal pour la trace
-                    AddXmlMsg(tempo)
+                    AddXmlMsg("Fichier décompressé " + DirDest + entry.FullName) ' Journal pour la trace
                 Next
             End Using
             UnZip = True
@@ -235,19 +230,16 @@ Module ModZip
             If AjoutDansZIP Then
                 TypeTraitement = ZipArchiveMode.Update
             Else
-                tempo = "Création fichier ZIP " + NomZip
-                AddXmlMsg(tempo)
+                AddXmlMsg("Création fichier ZIP " + NomZip)
                 TypeTraitement = ZipArchiveMode.Create
                 ' Create mode fails on an existing file, hence the delete.
                 If My.Computer.FileSystem.FileExists(NomZip) Then
-                    tempo = "Suppression avant extraction " + NomZip
-                    AddXmlMsg(tempo)
+                    AddXmlMsg("Suppression avant extraction " + NomZip)
                     My.Computer.FileSystem.DeleteFile(NomZip)
                 End If
             End If
             Using archive As ZipArchive = ZipFile.Open(NomZip, TypeTraitement)
-                tempo = "Zip fichier " + NomFichier
-                AddXmlMsg(tempo)
+                AddXmlMsg("Zip fichier " + NomFichier)
                 ' In Update mode an existing entry with the same name is not replaced; a second
                 ' entry is added.
                 archive.CreateEntryFromFile(Path.Combine(DossierFichier, NomFichier), NomFichier, CompressionLevel.Fastest)
@@ -255,8 +247,7 @@ Module ModZip
             ZipFiles = True
         Catch ex As Exception
             ZipErreur = ex.Message + vbCrLf + "Fichier a zipper=" + Path.Combine(DossierFichier, NomFichier) + vbCrLf + "Fichier Zip=" + NomZip
-            tempo = ex.Message
-            AddXmlMsg(tempo)
+            AddXmlMsg(ex.Message)
             ZipFiles = False
         End Try
         ' Trace
