@@ -214,7 +214,7 @@ Module ModSendMailV2
             If ShellDirect Then
                 ' Wait is False, so Shell returns at once; True here only means the program was
                 ' launched.
-                Dim processus As Double = Shell(Chr(34) + PgmSendMail + Chr(34) + " " + Chr(34) + NomFileMail + Chr(34), AppWinStyle.NormalFocus, False, -1)
+                Shell(Chr(34) + PgmSendMail + Chr(34) + " " + Chr(34) + NomFileMail + Chr(34), AppWinStyle.NormalFocus, False, -1)
                 CallSendMail = True
             Else
                 If ShellWait(Chr(34) + PgmSendMail + Chr(34) + " " + Chr(34) + NomFileMail + Chr(34), AppWinStyle.NormalFocus) Then CallSendMail = True
