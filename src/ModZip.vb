@@ -98,7 +98,7 @@ Module ModZip
     ''' the delete and trace paths to point inside it.
     ''' </summary>
     Public Function UnZip(ByRef NomFichierZip As String, ByRef DirDest As String) As Boolean
-        Dim NodeTempo As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
+        Dim DirTemp As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
         AddNode(NomFichierZip, DirDest)
         SaveNomZip = "" ' the next ZipFiles starts its own trace
         Dim tempo As String
@@ -132,7 +132,7 @@ Module ModZip
             ' IdXml starts at 0 for each run, so trace files restart at UnZip_1 and overwrite
             ' those of earlier runs.
             IdXml += 1
-            tempo = NodeTempo + "UnZip_" + CStr(IdXml) + ".XML"
+            tempo = DirTemp + "UnZip_" + CStr(IdXml) + ".XML"
             ZipXmlTrace.Save(tempo)
         Catch ex As Exception
             ZipErreur = "UnZip.SaveXML" + ex.Message
@@ -217,7 +217,7 @@ Module ModZip
     ''' accumulate in one trace.
     ''' </summary>
     Public Function ZipFiles(DossierFichier As String, NomFichier As String, NomZip As String, ByVal AjoutDansZIP As Boolean) As Boolean
-        Dim NodeTempo As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
+        Dim DirTemp As String = My.Computer.FileSystem.SpecialDirectories.Temp + "\"
         Dim TypeTraitement As ZipArchiveMode
         Dim tempo As String
 
@@ -255,7 +255,7 @@ Module ModZip
 
             ' Saved after every call as Temp\<zip name>.XML, replacing the previous save for that
             ' name.
-            tempo = NodeTempo + ExtraireNomFile(NomZip) + ".XML"
+            tempo = DirTemp + ExtraireNomFile(NomZip) + ".XML"
 
             ZipXmlTrace.Save(tempo)
         Catch ex As Exception
