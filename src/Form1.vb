@@ -44,20 +44,20 @@ Public Class Form1
     ''' Form1_Load. An error stops only this pattern; rows already added stay in the list.
     ''' </summary>
     Private Sub AddLigne(Dossier As String, Pat As String, TypeDossier As String)
-        Dim Lib1 As String
-        Dim Lib2 As Long
+        Dim LibDate As String
+        Dim LibTaille As Long
         Try
             ' Names match the upper-case pattern whatever their case, as on Windows.
             For Each FileName In My.Computer.FileSystem.GetFiles(Dossier).Where(Function(Nom) UCase(IO.Path.GetFileName(Nom)) Like Pat)
-                Lib1 = My.Computer.FileSystem.GetFileInfo(FileName).LastWriteTime
-                Lib2 = My.Computer.FileSystem.GetFileInfo(FileName).Length
+                LibDate = My.Computer.FileSystem.GetFileInfo(FileName).LastWriteTime
+                LibTaille = My.Computer.FileSystem.GetFileInfo(FileName).Length
                 Dim LstItem As New ListViewItem()
                 With LstItem
                     .Text = My.Computer.FileSystem.GetFileInfo(FileName).Name
                     ' The date is stored as text in the current culture; ChkVieux parses it back,
                     ' so both must run under the same culture.
-                    .SubItems.Add(Lib1)
-                    .SubItems.Add(Lib2)
+                    .SubItems.Add(LibDate)
+                    .SubItems.Add(LibTaille)
                     .SubItems.Add(TypeDossier)
                 End With
                 LstV1.Items.Add(LstItem)
@@ -190,10 +190,10 @@ Public Class Form1
     ''' rows; newer rows keep their state.
     ''' </summary>
     Private Sub ChkVieux_CheckedChanged(sender As Object, e As EventArgs) Handles ChkVieux.CheckedChanged
-        Dim Lib1 As Date
+        Dim LibDate As Date
         For Each lstItem As ListViewItem In LstV1.Items
-            Lib1 = lstItem.SubItems(1).Text
-            If DateDiff(DateInterval.Day, Lib1, Now) > 364 Then
+            LibDate = lstItem.SubItems(1).Text
+            If DateDiff(DateInterval.Day, LibDate, Now) > 364 Then
                 lstItem.Checked = ChkVieux.Checked
             End If
         Next
